@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using System.Collections.Generic;
 using System.Diagnostics;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
@@ -20,6 +21,9 @@ namespace Squid
         private int Speed;
         private int LengG;
         private int LengI;
+        private float LengStep;
+        private bool CheckOnly;
+        private List<MML> Parts = new List<MML>();
         private string[] ToneNo = new string[KEY_NUM];
         private string[] ScaleChar = new string[] { "C", "C+", "D", "D+", "E", "F", "F+", "G", "G+", "A", "A+", "B" };
 
@@ -53,6 +57,48 @@ namespace Squid
         private int GateStepValue;
         private ToneConst ToneValue;
         private int DurationValue;
+
+        /// <summary>
+        /// 同時に演奏するパートのチャネルとMML文字列です。
+        /// </summary>
+        public struct MmlSet
+        {
+            public int Channel;
+            public string MML;
+        }
+
+        /// <summary>
+        /// 和音名（C, D♭とD, E♭とE, FとF♯, G, A♭とA, B♭とBのタブ順）。
+        /// </summary>
+        public static string[] ChordName = new string[180];
+        private static int[][] ChordNote = new int[180][];
+        private static string[] RootName = { "C", "Db", "D", "Eb", "E", "F", "F#", "G", "Ab", "A", "Bb", "B" };
+        private static string[] KindName = { "", "m", "7", "m7", "maj7", "mM7", "6", "m6", "sus4", "7sus4", "dim", "dim7", "aug", "m7-5", "add9" };
+        private static int[][] KindNote = { new[] { 0, 4, 7 }, new[] { 0, 3, 7 }, new[] { 0, 4, 7, 10 }, new[] { 0, 3, 7, 10 }, new[] { 0, 4, 7, 11 },
+                                            new[] { 0, 3, 7, 11 }, new[] { 0, 4, 7, 9 }, new[] { 0, 3, 7, 9 }, new[] { 0, 5, 7 }, new[] { 0, 5, 7, 10 },
+                                            new[] { 0, 3, 6 }, new[] { 0, 3, 6, 9 }, new[] { 0, 4, 8 }, new[] { 0, 3, 6, 10 }, new[] { 0, 4, 7, 14 } };
+
+        // ErrChar 4～9 に当たる例外メッセージ
+        private static string[] ErrText = { "テンポの指定に間違いが有ります！", "オクターブの指定に間違いが有ります！", "音長の指定に間違いが有ります！",
+                                            "ゲート・ステップ比の指定に間違いが有ります！", "音量の指定に間違いが有ります！", "音色の指定に間違いが有ります！" };
+
+        static MML()
+        {
+            // タブC・Gは根音1つで3列、他のタブは根音2つで各3列（n = 行 * 列数 + 列）
+            int[] TabRoot = { 0, 1, 3, 5, 7, 8, 10 };
+            int i = 0;
+            for (int Tab = 0; Tab < 7; Tab++)
+            {
+                int Cols = (Tab == 0 | Tab == 4) ? 3 : 6;
+                for (int n = 0; n < Cols * 5; n++, i++)
+                {
+                    int Root = TabRoot[Tab] + (n % Cols) / 3;
+                    int Kind = (n / Cols) * 3 + n % 3;
+                    ChordName[i] = RootName[Root] + KindName[Kind];
+                    ChordNote[i] = Array.ConvertAll(KindNote[Kind], Note => Note + Root);
+                }
+            }
+        }
 
         public enum ToneConst
         {
@@ -383,6 +429,122 @@ namespace Squid
             PlayFlag = false;
         }
 
+        /// <summary>
+        /// MML文字列を検査してから、Channelで演奏を開始します（非同期）。
+        /// </summary>
+        /// <param name="MML">MML文字列</param>
+        /// <param name="ErrChar">不当な時のエラー番号（1～10）</param>
+        /// <returns>演奏を開始した時True</returns>
+        public bool Play(string MML, ref int ErrChar)
+        {
+            try
+            {
+                if (MML.Length == 0)
+                {
+                    ErrChar = 1;
+                    return false;
+                }
+                lock (Parts)
+                {
+                    if (Parts.Exists(Part => Part.Channel == Channel && Part.bgwPlay.IsBusy))
+                    {
+                        ErrChar = 2;
+                        return false;
+                    }
+                }
+                Squid.MML Check = NewPart(Channel);
+                Check.CheckOnly = true;
+                Check.ExecMML(MML);
+                StartPart(Channel, MML);
+                return true;
+            }
+            catch (MML_Exception ex)
+            {
+                int No = Array.IndexOf(ErrText, ex.Message);
+                ErrChar = No < 0 ? 10 : No + 4;
+                return false;
+            }
+            catch (Exception)
+            {
+                ErrChar = 3;
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// MML文字列の配列を、要素番号のチャネルで同時に演奏します（非同期）。
+        /// </summary>
+        public void Play(string[] MMLs)
+        {
+            MmlSet[] Sets = new MmlSet[MMLs.Length];
+            for (int i = 0; i < MMLs.Length; i++)
+            {
+                Sets[i].Channel = i;
+                Sets[i].MML = MMLs[i];
+            }
+            Play(Sets);
+        }
+
+        /// <summary>
+        /// MmlSetの配列を、それぞれのチャネルで同時に演奏します（非同期）。
+        /// </summary>
+        public void Play(MmlSet[] MMLs)
+        {
+            foreach (MmlSet Set in MMLs)
+            {
+                if (!string.IsNullOrEmpty(Set.MML))
+                    StartPart(Set.Channel, Set.MML);
+            }
+        }
+
+        /// <summary>
+        /// 全ての演奏を停止します。
+        /// </summary>
+        /// <returns>例外が発生した時False</returns>
+        public bool StopAll()
+        {
+            try
+            {
+                Cancel();
+                lock (Parts)
+                    Parts.ForEach(Part => Part.Cancel());
+                return true;
+            }
+            catch (Exception)
+            {
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Channelでテスト用の音階を演奏します（非同期）。
+        /// </summary>
+        public void Test()
+        {
+            StartPart(Channel, "T120L8CDEFGAB>C");
+        }
+
+        // プレーヤーの設定を引き継ぎ、自分の状態とBackgroundWorkerを持つパートを作る
+        private Squid.MML NewPart(int Channel)
+        {
+            Squid.MML Part = (Squid.MML)MemberwiseClone();
+            Part.ChannelValue = Channel;
+            Part.bgwPlay = new BackgroundWorker();
+            Part.bgwPlay.WorkerSupportsCancellation = true;
+            return Part;
+        }
+
+        private void StartPart(int Channel, string MML)
+        {
+            Squid.MML Part = NewPart(Channel);
+            lock (Parts)
+            {
+                Parts.RemoveAll(Done => !Done.bgwPlay.IsBusy);
+                Parts.Add(Part);
+            }
+            Part.bgwPlay.RunWorkerAsync(MML);
+        }
+
         private void backgroundWorker_DoWork(object sender, DoWorkEventArgs e)
         {
             string MML = Conversions.ToString(e.Argument);
@@ -398,7 +560,10 @@ namespace Squid
             bool HasArg;
             int Tmpnum;
             int j = 0;
-            PlayFlag = true;
+            PlayFlag = !bgwPlay.CancellationPending;    // 開始前に停止された時は演奏しない
+            LengStep = 4.0f / Duration;
+            LengG = (int)System.Math.Round(Speed * LengStep);
+            Send(((Enum)Tone).ToString("X") + "C" + Channel.ToString("X"));
             while (j < MML.Length & PlayFlag)
             {
                 HasArg = false;
@@ -516,25 +681,7 @@ namespace Squid
                         }
                     }
 
-                    Tmpnum = Octave * 12 + Char;
-                    int vol = Volume;
-                    string Command = vol.ToString("X") + Tmpnum.ToString("X").PadLeft(2, '0') + "90";
-
-                    midiOutShortMsg(HDL, System.Convert.ToInt32(Command, 16));
-                    if (HasArg)
-                        System.Threading.Thread.Sleep((int)System.Math.Round(LengI * (GateStep / 8.0d)));
-                    else
-                    {
-                        System.Threading.Thread.Sleep((int)System.Math.Round(LengG * (GateStep / 8.0d)));
-                    }
-                    Command = Command.Substring(0, Command.Length - 2) + "80";
-                    midiOutShortMsg(HDL, System.Convert.ToInt32(Command, 16));
-                    if (HasArg)
-                        System.Threading.Thread.Sleep((int)System.Math.Round(LengI * ((8 - GateStep) / 8.0d)));
-                    else
-                    {
-                        System.Threading.Thread.Sleep((int)System.Math.Round(LengG * ((8 - GateStep) / 8.0d)));
-                    }
+                    Sound(new int[] { Octave * 12 + Char }, HasArg ? LengI : LengG);
                 }
                 // Rest note
                 else if (Operators.CompareString(MML.Substring(j, 1), "R", false) == 0 | Operators.CompareString(MML.Substring(j, 1), "P", false) == 0)
@@ -582,10 +729,10 @@ namespace Squid
                         }
                     }
                     if (HasArg)
-                        Thread.Sleep(LengI);
+                        Wait(LengI);
                     else
                     {
-                        Thread.Sleep(LengG);
+                        Wait(LengG);
                     }
                 }
                 // High tone
@@ -616,6 +763,7 @@ namespace Squid
                                 HasArg = true;
                                 Tempo = Tmpnum;
                                 Speed = (int)System.Math.Round(60000.0d / Tempo);
+                                LengG = (int)System.Math.Round(Speed * LengStep);
                             }
                         }
                     }
@@ -668,7 +816,8 @@ namespace Squid
                                         j += 1;
                                     }
                                 }
-                                LengG = (int)System.Math.Round((float)(Speed * (4.0f / Tmpnum) * Addstep));
+                                LengStep = 4.0f / Tmpnum * Addstep;
+                                LengG = (int)System.Math.Round(Speed * LengStep);
                             }
                         }
                     }
@@ -738,8 +887,8 @@ namespace Squid
                         }
                         if (!HasArg)
                             throw new MML_Exception("音色の指定に間違いが有ります！");
-                        string Command = ((Enum)Tone).ToString("X").PadLeft(2, '0') + "C0";
-                        midiOutShortMsg(HDL, System.Convert.ToInt32(Command, 16));
+                        string Command = ((Enum)Tone).ToString("X").PadLeft(2, '0') + "C" + Channel.ToString("X");
+                        Send(Command);
                     }
                 }
                 // Volume setting
@@ -763,6 +912,16 @@ namespace Squid
                     if (!HasArg)
                         throw new MML_Exception("音量の指定に間違いが有ります！");
                 }
+                // Chord
+                else if (Operators.CompareString(MML.Substring(j, 1), "[", false) == 0)
+                {
+                    int Last = MML.IndexOf("]", j);
+                    int No = Last < 0 ? -1 : Array.FindIndex(ChordName, Name => Operators.CompareString(Name.ToUpper(), MML.Substring(j + 1, Last - j - 1), false) == 0);
+                    if (No < 0)
+                        throw new MML_Exception(MML.Substring(j, 1) + "(" + Strings.Asc(MML.Substring(j, 1)) + ")");
+                    j = Last + 1;
+                    Sound(Array.ConvertAll(ChordNote[No], Note => Octave * 12 + Note), LengG);
+                }
                 // NOT USED
                 else if (Operators.CompareString(MML.Substring(j, 1), "{", false) == 0)
                     j += 1;
@@ -770,6 +929,30 @@ namespace Squid
                     throw new MML_Exception(MML.Substring(j, 1) + "(" + Strings.Asc(MML.Substring(j, 1)) + ")");
             }
             PlayFlag = false;
+        }
+
+        // 音符（和音）を鳴らし、ゲート・ステップ比で止める
+        private void Sound(int[] Notes, int Leng)
+        {
+            foreach (int Note in Notes)
+                Send(Volume.ToString("X") + Note.ToString("X").PadLeft(2, '0') + "9" + Channel.ToString("X"));
+            Wait((int)System.Math.Round(Leng * (GateStep / 8.0d)));
+            foreach (int Note in Notes)
+                Send(Volume.ToString("X") + Note.ToString("X").PadLeft(2, '0') + "8" + Channel.ToString("X"));
+            Wait((int)System.Math.Round(Leng * ((8 - GateStep) / 8.0d)));
+        }
+
+        // 検査のみの時は、送信も待機もしない
+        private void Send(string Command)
+        {
+            if (!CheckOnly)
+                midiOutShortMsg(HDL, System.Convert.ToInt32(Command, 16));
+        }
+
+        private void Wait(int Leng)
+        {
+            if (!CheckOnly)
+                Thread.Sleep(Leng);
         }
 
         private string GetNumber(string MML, int Ptr)
