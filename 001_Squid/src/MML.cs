@@ -68,7 +68,7 @@ namespace Squid
         }
 
         /// <summary>
-        /// 和音名（C, D♭とD, E♭とE, FとF♯, G, A♭とA, B♭とBのタブ順）。
+        /// 和音名（C, DbとD, EbとE, FとF#, G, AbとA, BbとBのタブ順）。
         /// </summary>
         public static string[] ChordName = new string[180];
         private static int[][] ChordNote = new int[180][];
