@@ -2,7 +2,8 @@
  * Built as libwinmm.so, Mono loads it for "winmm.dll". It makes no sound: each message that
  * midiOutShortMsg is given becomes one line "<ms since the device was opened> <message as
  * 6 upper-case hex digits>" in the file named by WINMM_LOG, or on standard error when that is
- * unset. Only the four functions that Squid.MML declares are here. */
+ * unset; midiOutClose writes "<ms> CLOSE" there. Only the four functions that Squid.MML declares
+ * are here. */
 #include <stdio.h>
 #include <stdlib.h>
 #include <time.h>
@@ -21,7 +22,8 @@ int midiOutOpen(int *hMidiOut, int uDeviceID, int dwCallback, int dwInstance, in
     return 0;
 }
 
-int midiOutShortMsg(int hMidiOut, int dwMsg)
+/* Appends "<ms since the device was opened> <text>" to the log. */
+static int Log(const char *text)
 {
     struct timespec now;
     const char *name = getenv("WINMM_LOG");
@@ -30,13 +32,21 @@ int midiOutShortMsg(int hMidiOut, int dwMsg)
     if (out == NULL)
         return 1;
     clock_gettime(CLOCK_MONOTONIC, &now);
-    fprintf(out, "%ld %06X\n", (long)((now.tv_sec - opened.tv_sec) * 1000 + (now.tv_nsec - opened.tv_nsec) / 1000000), dwMsg);
+    fprintf(out, "%ld %s\n", (long)((now.tv_sec - opened.tv_sec) * 1000 + (now.tv_nsec - opened.tv_nsec) / 1000000), text);
     if (out != stderr)
         fclose(out);
     return 0;
 }
 
+int midiOutShortMsg(int hMidiOut, int dwMsg)
+{
+    char text[16];
+
+    sprintf(text, "%06X", dwMsg);
+    return Log(text);
+}
+
 int midiOutClose(int hMidiOut)
 {
-    return 0;
+    return Log("CLOSE");
 }

@@ -11,7 +11,7 @@ using System.Runtime.CompilerServices;
 
 namespace Squid
 {
-    public class MML
+    public class MML : IDisposable
     {
         private const int KEY_NUM = 60;
         private int HDL;
@@ -401,6 +401,8 @@ namespace Squid
                 throw new MML_Exception("御使用の環境では、MIDI音源を使用出来ません！");
             // MIDIデバイスを開く
             int result = MML.midiOutOpen(ref HDL, -1, 0, 0, 0);
+            if (result != 0)
+                throw new MML_Exception("御使用の環境では、MIDI音源を使用出来ません！");
 
             bgwPlay = new BackgroundWorker();
             bgwPlay.WorkerReportsProgress = true;
@@ -416,6 +418,10 @@ namespace Squid
         {
             if (MML.Length == 0)
                 throw new MML_Exception("MML文字列が指定されて居ません！");
+            // 演奏の前に全体を検査し、間違いはMML_Exceptionで知らせる
+            Squid.MML Check = NewPart(Channel);
+            Check.CheckOnly = true;
+            Check.ExecMML(MML);
 
             bgwPlay.RunWorkerAsync(MML);
         }
@@ -514,6 +520,15 @@ namespace Squid
             {
                 return false;
             }
+        }
+
+        /// <summary>
+        /// 全ての演奏を停止し、MIDIデバイスを閉じます。
+        /// </summary>
+        public void Dispose()
+        {
+            StopAll();
+            midiOutClose(HDL);
         }
 
         /// <summary>
@@ -806,11 +821,11 @@ namespace Squid
                                 j += CStr.Length;
                                 HasArg = true;
                                 Addstep = 1.0f;
-                                if (Operators.CompareString(MML.Substring(j, 1), ".", false) == 0)
+                                if (j < MML.Length && Operators.CompareString(MML.Substring(j, 1), ".", false) == 0)
                                 {
                                     Addstep *= 1.5f;
                                     j += 1;
-                                    if (Operators.CompareString(MML.Substring(j, 1), ".", false) == 0)
+                                    if (j < MML.Length && Operators.CompareString(MML.Substring(j, 1), ".", false) == 0)
                                     {
                                         Addstep *= 1.5f;
                                         j += 1;
@@ -849,7 +864,7 @@ namespace Squid
                 else if (Operators.CompareString(MML.Substring(j, 1), "@", false) == 0)
                 {
                     j += 1;
-                    if (Operators.CompareString(MML.Substring(j, 1), "V", false) == 0)
+                    if (j < MML.Length && Operators.CompareString(MML.Substring(j, 1), "V", false) == 0)
                     {
                         j += 1;
                         // Volume setting

@@ -7,7 +7,7 @@ namespace Squid.Tests
     public class MMLTests
     {
         [Fact]
-        public void Play_SoundsNotesRestsAndOctaves_AndRejectsAnEmptyText()
+        public void Play_SoundsNotesRestsAndOctaves_AndRejectsAnEmptyOrFaultyText()
         {
             var Log = new DeviceLog();
             var Player = new MML();
@@ -18,6 +18,7 @@ namespace Squid.Tests
             // E8. (188 ms) and R16 (62 ms) lie between E and >C
             Assert.InRange(Sent[7].Ms - Sent[5].Ms, 240, 400);
             Assert.Throws<MML_Exception>(() => Player.Play(""));
+            Assert.Throws<MML_Exception>(() => new MML().Play("CL0C"));
         }
 
         [Fact]
@@ -65,7 +66,7 @@ namespace Squid.Tests
 
         [Theory]
         [InlineData("", 1)]
-        [InlineData("C@", 3)]
+        [InlineData(null, 3)]
         [InlineData("CT59C", 4)]
         [InlineData("CO11C", 5)]
         [InlineData("CL0C", 6)]

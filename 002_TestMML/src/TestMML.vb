@@ -91,6 +91,11 @@ Public Class TestMML
         Next
     End Sub
 
+    Private Sub TestMML_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+        'MIDIデバイスを閉じる
+        If Player IsNot Nothing Then Player.Dispose()
+    End Sub
+
     Private Sub btnPlay_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPlay.Click
         If radMethod1.Checked Then
             '第一の方法
@@ -125,7 +130,7 @@ Public Class TestMML
                     End If
                 End If
             Catch ex As Exception
-                MessageBox.Show("ErrMes(N)", "例外", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(ex.Message, "例外", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         ElseIf radMethod2.Checked Then
             '第二の方法

@@ -62,7 +62,8 @@ Public Class TestMMLTests
     End Function
 
     <Fact>
-    Public Sub Start_FillsTheSevenTabsWithBlueChordLabels()
+    Public Sub Start_FillsTheSevenTabsWithBlueChordLabels_AndClosingClosesTheDevice()
+        Dim Log As New DeviceLog()
         Dim Tabs = {"tabC", "tabD", "tabE", "tabF", "tabG", "tabA", "tabB"}.Select(Function(Name) Find(Of TabPage)(Name).Controls.OfType(Of Label)().Where(Function(Chord) Chord.Name = "").ToList()).ToList()
         Assert.Equal("MMLテスト", Window.Text)
         Assert.Equal({15, 30, 30, 30, 15, 30, 30}, Tabs.Select(Function(Tab) Tab.Count))
@@ -70,6 +71,8 @@ Public Class TestMMLTests
         Assert.All(Tabs.SelectMany(Function(Tab) Tab), Sub(Chord) Assert.Equal(Color.Blue, Chord.BackColor))
         ' On tab D, D flat fills the first three columns and D the last three
         Assert.Equal({"Db", "Db", "Db", "D", "D", "D"}, Tabs(1).Take(6).Select(Function(Chord) Chord.Text.Substring(0, If(Chord.Text.StartsWith("Db"), 2, 1))))
+        Window.Close()
+        Assert.Equal({"CLOSE"}, Log.Wait(1).Select(Function(m) m.Msg))
     End Sub
 
     <Fact>
