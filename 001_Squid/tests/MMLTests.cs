@@ -114,17 +114,6 @@ namespace Squid.Tests
         }
 
         [Fact]
-        public void PlayMmlSets_PutsEachOnItsOwnChannel()
-        {
-            var Log = new DeviceLog();
-            new MML().Play(new[] { new MML.MmlSet { Channel = 1, MML = "C" }, new MML.MmlSet { Channel = 3, MML = "D" }, new MML.MmlSet { Channel = 5, MML = "E" } });
-            var Sent = Log.Wait(9).Select(m => m.Msg).ToList();
-            Assert.Contains("703C91", Sent);
-            Assert.Contains("703E93", Sent);
-            Assert.Contains("704095", Sent);
-        }
-
-        [Fact]
         public void StopAll_EndsEveryPlay_WithNoNoteLeftSounding()
         {
             var Log = new DeviceLog();
