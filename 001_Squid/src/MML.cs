@@ -1,5 +1,4 @@
 using System;
-using System.Collections;
 using System.Collections.Generic;
 using System.Diagnostics;
 using Microsoft.VisualBasic;
@@ -245,8 +244,6 @@ namespace Squid
         [DllImport("winmm.dll", CharSet = CharSet.Auto)]
         private static extern int midiOutGetNumDevs();
 
-        static ArrayList __ENCList = new ArrayList();
-
         /// <summary>使用するMIDI音源のチャネルを設定します。0～15</summary>
         public int Channel
         {
@@ -379,9 +376,6 @@ namespace Squid
 
         public MML()
         {
-            lock (__ENCList)
-                __ENCList.Add(new WeakReference(this));
-
             Cmd = "";
             Num = 255;
             PlayFlag = false;
