@@ -268,7 +268,7 @@ namespace Squid
             }
             set
             {
-                if (value >= KEY_NUM & value <= 240)
+                if (value >= 60 & value <= 240)
                 {
                     TempoValue = value;
                     Speed = (int)System.Math.Round(60000.0 / TempoValue);
@@ -766,7 +766,7 @@ namespace Squid
                     {
                         if (int.TryParse(CStr, out Tmpnum))
                         {
-                            if (Tmpnum >= KEY_NUM & Tmpnum <= 240)
+                            if (Tmpnum >= 60 & Tmpnum <= 240)
                             {
                                 j += CStr.Length;
                                 HasArg = true;
