@@ -347,7 +347,7 @@ namespace Squid
             }
             set
             {
-                if ((int)value >= (int)ToneConst.AcousticGrandPiano & (int)value <= (int)ToneConst.Gunshot)
+                if (value >= ToneConst.AcousticGrandPiano & value <= ToneConst.Gunshot)
                     ToneValue = value;
                 else
                 {
@@ -556,7 +556,7 @@ namespace Squid
 
         private void backgroundWorker_DoWork(object sender, DoWorkEventArgs e)
         {
-            string MML = Conversions.ToString(e.Argument);
+            string MML = (string)e.Argument;
             ExecMML(MML);
         }
 
@@ -572,7 +572,7 @@ namespace Squid
             PlayFlag = !bgwPlay.CancellationPending;    // 開始前に停止された時は演奏しない
             LengStep = 4.0f / Duration;
             LengG = (int)System.Math.Round(Speed * LengStep);
-            Send(((Enum)Tone).ToString("X") + "C" + Channel.ToString("X"));
+            Send(Tone.ToString("X") + "C" + Channel.ToString("X"));
             while (j < MML.Length & PlayFlag)
             {
                 HasArg = false;
@@ -684,7 +684,7 @@ namespace Squid
                                     {
                                         throw new MML_Exception(ex.Message);
                                     }
-                                    LengI = (int)System.Math.Round((float)(Speed * (4.0f / Tmpnum) * Addstep));
+                                    LengI = (int)System.Math.Round(Speed * (4.0f / Tmpnum) * Addstep);
                                 }
                             }
                         }
@@ -732,7 +732,7 @@ namespace Squid
                                     {
                                         throw new MML_Exception(ex.Message);
                                     }
-                                    LengI = (int)System.Math.Round((float)(Speed * (4.0f / Tmpnum) * Addstep));
+                                    LengI = (int)System.Math.Round(Speed * (4.0f / Tmpnum) * Addstep);
                                 }
                             }
                         }
@@ -896,7 +896,7 @@ namespace Squid
                         }
                         if (!HasArg)
                             throw new MML_Exception("音色の指定に間違いが有ります！");
-                        string Command = ((Enum)Tone).ToString("X").PadLeft(2, '0') + "C" + Channel.ToString("X");
+                        string Command = Tone.ToString("X").PadLeft(2, '0') + "C" + Channel.ToString("X");
                         Send(Command);
                     }
                 }
