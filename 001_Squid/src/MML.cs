@@ -394,8 +394,7 @@ namespace Squid
             if (MML.midiOutGetNumDevs() == 0)
                 throw new MML_Exception("御使用の環境では、MIDI音源を使用出来ません！");
             // MIDIデバイスを開く
-            int result = MML.midiOutOpen(ref HDL, -1, 0, 0, 0);
-            if (result != 0)
+            if (MML.midiOutOpen(ref HDL, -1, 0, 0, 0) != 0)
                 throw new MML_Exception("御使用の環境では、MIDI音源を使用出来ません！");
 
             bgwPlay = new BackgroundWorker();
@@ -556,8 +555,7 @@ namespace Squid
 
         private void backgroundWorker_DoWork(object sender, DoWorkEventArgs e)
         {
-            string MML = (string)e.Argument;
-            ExecMML(MML);
+            ExecMML((string)e.Argument);
         }
 
         void ExecMML(string MML)
@@ -629,8 +627,7 @@ namespace Squid
                     if (j < MML.Length)
                     {
                         // 半音指定
-                        string Scale = MML.Substring(j, 1);
-                        switch (Scale)
+                        switch (MML.Substring(j, 1))
                         {
                             case "+":
                             case "#":
@@ -896,8 +893,7 @@ namespace Squid
                         }
                         if (!HasArg)
                             throw new MML_Exception("音色の指定に間違いが有ります！");
-                        string Command = Tone.ToString("X").PadLeft(2, '0') + "C" + Channel.ToString("X");
-                        Send(Command);
+                        Send(Tone.ToString("X").PadLeft(2, '0') + "C" + Channel.ToString("X"));
                     }
                 }
                 // Volume setting
