@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Diagnostics;
 using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 using System.Runtime.InteropServices;
 using System.ComponentModel;
 using System.Threading;
@@ -574,7 +573,7 @@ namespace Squid
             while (j < MML.Length & PlayFlag)
             {
                 HasArg = false;
-                if (0 <= Operators.CompareString(MML.Substring(j, 1), "A", false) && Operators.CompareString(MML.Substring(j, 1), "G", false) <= 0)
+                if (MML[j] >= 'A' && MML[j] <= 'G')
                 {
 
                     // 音符指定（音階指定）
@@ -662,11 +661,11 @@ namespace Squid
 
                                     try
                                     {
-                                        if (Operators.CompareString(MML.Substring(j, 1), ".", false) == 0)
+                                        if (MML.Substring(j, 1) == ".")
                                         {
                                             Addstep *= 1.5f;
                                             j += 1;
-                                            if (Operators.CompareString(MML.Substring(j, 1), ".", false) == 0)
+                                            if (MML.Substring(j, 1) == ".")
                                             {
                                                 Addstep *= 1.5f;
                                                 j += 1;
@@ -690,7 +689,7 @@ namespace Squid
                     Sound(new int[] { Octave * 12 + Char }, HasArg ? LengI : LengG);
                 }
                 // Rest note
-                else if (Operators.CompareString(MML.Substring(j, 1), "R", false) == 0 | Operators.CompareString(MML.Substring(j, 1), "P", false) == 0)
+                else if (MML.Substring(j, 1) == "R" | MML.Substring(j, 1) == "P")
                 {
                     // 音価指定（の前にR(P)を読み飛ばし）
                     j += 1;
@@ -710,11 +709,11 @@ namespace Squid
 
                                     try
                                     {
-                                        if (Operators.CompareString(MML.Substring(j, 1), ".", false) == 0)
+                                        if (MML.Substring(j, 1) == ".")
                                         {
                                             Addstep *= 1.5f;
                                             j += 1;
-                                            if (Operators.CompareString(MML.Substring(j, 1), ".", false) == 0)
+                                            if (MML.Substring(j, 1) == ".")
                                             {
                                                 Addstep *= 1.5f;
                                                 j += 1;
@@ -742,19 +741,19 @@ namespace Squid
                     }
                 }
                 // High tone
-                else if (Operators.CompareString(MML.Substring(j, 1), ">", false) == 0)
+                else if (MML.Substring(j, 1) == ">")
                 {
                     Octave += 1; if (Octave > 10) Octave = 10;
                     j += 1;
                 }
                 // Low tone
-                else if (Operators.CompareString(MML.Substring(j, 1), "<", false) == 0)
+                else if (MML.Substring(j, 1) == "<")
                 {
                     Octave -= 1; if (Octave < 0) Octave = 0;
                     j += 1;
                 }
                 // Tempo setting
-                else if (Operators.CompareString(MML.Substring(j, 1), "T", false) == 0)
+                else if (MML.Substring(j, 1) == "T")
                 {
                     j += 1;
 
@@ -777,7 +776,7 @@ namespace Squid
                         throw new MML_Exception("テンポの指定に間違いが有ります！");
                 }
                 // Octave setting
-                else if (Operators.CompareString(MML.Substring(j, 1), "O", false) == 0)
+                else if (MML.Substring(j, 1) == "O")
                 {
                     j += 1;
 
@@ -798,7 +797,7 @@ namespace Squid
                         throw new MML_Exception("オクターブの指定に間違いが有ります！");
                 }
                 // Note Length setting
-                else if (Operators.CompareString(MML.Substring(j, 1), "L", false) == 0)
+                else if (MML.Substring(j, 1) == "L")
                 {
                     j += 1;
 
@@ -812,11 +811,11 @@ namespace Squid
                                 j += CStr.Length;
                                 HasArg = true;
                                 Addstep = 1.0f;
-                                if (j < MML.Length && Operators.CompareString(MML.Substring(j, 1), ".", false) == 0)
+                                if (j < MML.Length && MML.Substring(j, 1) == ".")
                                 {
                                     Addstep *= 1.5f;
                                     j += 1;
-                                    if (j < MML.Length && Operators.CompareString(MML.Substring(j, 1), ".", false) == 0)
+                                    if (j < MML.Length && MML.Substring(j, 1) == ".")
                                     {
                                         Addstep *= 1.5f;
                                         j += 1;
@@ -831,7 +830,7 @@ namespace Squid
                         throw new MML_Exception("音長の指定に間違いが有ります！");
                 }
                 // GateStep setting
-                else if (Operators.CompareString(MML.Substring(j, 1), "Q", false) == 0)
+                else if (MML.Substring(j, 1) == "Q")
                 {
                     j += 1;
 
@@ -852,10 +851,10 @@ namespace Squid
                         throw new MML_Exception("ゲート・ステップ比の指定に間違いが有ります！");
                 }
                 // Volume and Instrumental timbre setting
-                else if (Operators.CompareString(MML.Substring(j, 1), "@", false) == 0)
+                else if (MML.Substring(j, 1) == "@")
                 {
                     j += 1;
-                    if (j < MML.Length && Operators.CompareString(MML.Substring(j, 1), "V", false) == 0)
+                    if (j < MML.Length && MML.Substring(j, 1) == "V")
                     {
                         j += 1;
                         // Volume setting
@@ -897,7 +896,7 @@ namespace Squid
                     }
                 }
                 // Volume setting
-                else if (Operators.CompareString(MML.Substring(j, 1), "V", false) == 0)
+                else if (MML.Substring(j, 1) == "V")
                 {
                     j += 1;
 
@@ -918,17 +917,17 @@ namespace Squid
                         throw new MML_Exception("音量の指定に間違いが有ります！");
                 }
                 // Chord
-                else if (Operators.CompareString(MML.Substring(j, 1), "[", false) == 0)
+                else if (MML.Substring(j, 1) == "[")
                 {
                     int Last = MML.IndexOf("]", j);
-                    int No = Last < 0 ? -1 : Array.FindIndex(ChordName, Name => Operators.CompareString(Name.ToUpper(), MML.Substring(j + 1, Last - j - 1), false) == 0);
+                    int No = Last < 0 ? -1 : Array.FindIndex(ChordName, Name => Name.ToUpper() == MML.Substring(j + 1, Last - j - 1));
                     if (No < 0)
                         throw new MML_Exception(MML.Substring(j, 1) + "(" + Strings.Asc(MML.Substring(j, 1)) + ")");
                     j = Last + 1;
                     Sound(Array.ConvertAll(ChordNote[No], Note => Octave * 12 + Note), LengG);
                 }
                 // NOT USED
-                else if (Operators.CompareString(MML.Substring(j, 1), "{", false) == 0)
+                else if (MML.Substring(j, 1) == "{")
                     j += 1;
                 else
                     throw new MML_Exception(MML.Substring(j, 1) + "(" + Strings.Asc(MML.Substring(j, 1)) + ")");
