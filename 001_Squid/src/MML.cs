@@ -272,9 +272,6 @@ namespace Squid
                     TempoValue = value;
                     Speed = (int)System.Math.Round(60000.0 / TempoValue);
                 }
-                else
-                {
-                }
             }
         }
 
@@ -291,9 +288,6 @@ namespace Squid
             {
                 if (value >= 0 & value <= 10)
                     OctaveValue = value;
-                else
-                {
-                }
             }
         }
 
@@ -310,9 +304,6 @@ namespace Squid
             {
                 if (value >= 0 & value <= 127)
                     VolumeValue = value;
-                else
-                {
-                }
             }
         }
 
@@ -329,9 +320,6 @@ namespace Squid
             {
                 if (value >= 1 & value <= 8)
                     GateStepValue = value;
-                else
-                {
-                }
             }
         }
 
@@ -348,9 +336,6 @@ namespace Squid
             {
                 if (value >= ToneConst.AcousticGrandPiano & value <= ToneConst.Gunshot)
                     ToneValue = value;
-                else
-                {
-                }
             }
         }
 
@@ -367,9 +352,6 @@ namespace Squid
             {
                 if (value >= 1 & value <= 128)
                     DurationValue = value;
-                else
-                {
-                }
             }
         }
 
